@@ -130,7 +130,7 @@ Module JsonMdl
 
         'オブジェクトに設定されたJsonDataをToken指定でセレクト
         'オブジェクトをDictionalyに変換できない場合は、Listデータとし処理する
-        Public ReadOnly Property SelectToken(pToken As String) As Object
+        Default Public ReadOnly Property SelectToken(pToken As String) As Object
             Get
 
                 ' This call is late-bound on Object and resolves at run time to the deserialized
@@ -142,7 +142,7 @@ Module JsonMdl
         End Property
 
         'cJsonList変数のIndex指定でSelect
-        Public ReadOnly Property SelectToken(pIndex As Integer) As Object
+        Default Public ReadOnly Property SelectToken(pIndex As Integer) As Object
             Get
 
                 ' Indexes the list built by the JsonObject setter; an index past the end throws

@@ -51,7 +51,7 @@ Module http_mod
                 DebugModule.PrintLog("WEBリクエスト：" & JsonCom.Path & JsonCom.Target)
                 JsonCom.doPost("getNewProgramFilePath", sndDat)
                 DebugModule.PrintLog("WEB応答受信：" & JsonCom.Path & JsonCom.Target)
-                rtnDat = JsonCom("getNewProgramFilePath").ReturnData
+                rtnDat = JsonCom.Packets("getNewProgramFilePath").ReturnData
                 DebugModule.PrintLog("受信内容：" & rtnDat.ToString())
             End If
         End SyncLock
