@@ -20,7 +20,7 @@ Public Class Form1
 
         If cmds.Length > 1 Then    '厳密にはcmds(0) = 実行されたアプリケーション名、cmds(1)はコマンドライン
             Dim tstr As String = cmds(1).Trim()
-            If tstr.Substring(0, 2) = "v=" Then
+            If tstr.StartsWith("v=") Then
                 gBoot = _BOOT_OPT._FORCE_OVERWRITE    '強制上書き
             ElseIf tstr.ToUpper() = "TST" Then
                 gTestFlag = True

@@ -35,7 +35,7 @@ Module http_mod
                 ' Only a second argument starting with "v=" is sent, whole, including the prefix;
                 ' otherwise the version is empty.
                 If 1 < cmds.Length Then
-                    If cmds(1).Substring(0, 2) = "v=" Then
+                    If cmds(1).StartsWith("v=") Then
                         version = cmds(1)
                     End If
                 Else
@@ -58,10 +58,10 @@ Module http_mod
 
         ' First element "false" means the service is not ready; it waits 10 ms and asks again with
         ' the same arguments, with no retry limit. pPath is ByRef, so the retry fills the caller's
-        ' variable.
+        ' variable, and the retry's result is returned.
         If rtnDat(0).ToString = "false" Then
             System.Threading.Thread.Sleep(10)
-            getNewProgramFilePath(cmds, pPath)
+            getNewProgramFilePath = getNewProgramFilePath(cmds, pPath)
             Exit Function
         ElseIf rtnDat(1).ToString <> "null" And rtnDat(1).ToString <> String.Empty Then
             Dim obj As Object = rtnDat(1)
