@@ -87,7 +87,10 @@ Module UpdateServer
                 Console.WriteLine(host & " " & request.Method & " " & request.Target)
                 Dim build As String = Path.Combine(Builds, Uri.UnescapeDataString(request.Target.Substring(request.Target.LastIndexOf("/"c) + 1)))
                 If request.Method = "GET" AndAlso request.Target.StartsWith(AppPath) AndAlso File.Exists(build) Then
-                    Reply(stream, "200 OK", File.ReadAllBytes(build), "Content-Type: application/octet-stream")
+                    Using bytes As FileStream = File.OpenRead(build)
+                        Reply(stream, "200 OK", Nothing, "Content-Type: application/octet-stream" & vbCrLf & "Content-Length: " & bytes.Length)
+                        bytes.CopyTo(stream)
+                    End Using
                 Else
                     Reply(stream, "404 Not Found", New Byte() {})
                 End If
