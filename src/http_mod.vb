@@ -27,6 +27,7 @@ Module http_mod
                 JsonCom.Path = _domain_kb
 
                 If Common.gTestFlag Then
+                    JsonCom.Path = TEST_SERVER
                 Else
                 End If
 
