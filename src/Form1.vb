@@ -169,11 +169,11 @@ Public Class Form1
         Do
             If System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable() = True Then
                 Dim res As HttpWebResponse = Nothing
+                Dim ck_server As String = "https://www.valvivo.vendor-a.example/valvivo10000/"
+                If chk_cnt = 0 Then
+                    ck_server = "https://www.valvivo.vendor-b.example/valvivo10000/"
+                End If
                 Try
-                    Dim ck_server As String = "https://www.valvivo.vendor-a.example/valvivo10000/"
-                    If chk_cnt = 0 Then
-                        ck_server = "https://www.valvivo.vendor-b.example/valvivo10000/"
-                    End If
                     PrintLog("WEB接続確認開始：" & ck_server)
 
                     Dim req As HttpWebRequest = WebRequest.Create(ck_server)
@@ -187,8 +187,10 @@ Public Class Form1
                     PrintLog("WEB接続確認失敗：" & e.Message.ToString())
                     If e.Message.IndexOf("(407) プロキシ認証が必要です") >= 0 Then
                         ret = 2
+                        _domain_kb = ck_server
                     ElseIf e.Message.IndexOf("(407) Proxy Authentication Required") >= 0 Then
                         ret = 2
+                        _domain_kb = ck_server
                     Else
                         ret = -1
                     End If
