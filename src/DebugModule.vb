@@ -8,6 +8,10 @@ Module DebugModule
     'デバック用のログ出力
     Public Sub PrintLog(pMsg As String)
         Try
+            If DebugMode Then
+                create_logdir()
+                File.AppendAllText(log_dir & "\" & DebugLog, Now.ToString("yyyy/MM/dd HH:mm:ss") & " " & pMsg & vbCrLf)
+            End If
         Catch ex As Exception
         End Try
     End Sub
