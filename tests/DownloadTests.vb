@@ -8,6 +8,7 @@ Imports Xunit
 Public Class DownloadTests
 
     Private Const FirstServer As String = "https://www.valvivo.vendor-b.example/valvivo10000/"
+    Private Const SecondServer As String = "https://www.valvivo.vendor-a.example/valvivo10000/"
     Private ReadOnly Builds As String = Environment.GetEnvironmentVariable("TORVEREN_BUILDS")
     Private ReadOnly App As String = Environment.GetEnvironmentVariable("TORVEREN_APP")
     Private ReadOnly Exe As String = Path.Combine(GetAppPath(), ExeFile)
@@ -25,6 +26,21 @@ Public Class DownloadTests
     Private Sub AddBuild(name As String, age As Integer)
         File.Copy(App, Path.Combine(Builds, name))
         File.SetLastWriteTimeUtc(Path.Combine(Builds, name), DateTime.UtcNow.AddHours(-age))
+    End Sub
+
+    ' Runs work with http_proxy pointing at another proxy, as the program reads it.
+    Private Sub ThroughProxy(proxy As String, work As Action)
+        Dim plain As String = Environment.GetEnvironmentVariable("http_proxy")
+        Environment.SetEnvironmentVariable("http_proxy", proxy)
+        WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy()
+        Try
+            work()
+        Finally
+            Environment.SetEnvironmentVariable("http_proxy", plain)
+            WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy()
+            ProxyUser = ""
+            ProxyPass = ""
+        End Try
     End Sub
 
     Private Function Posts() As Integer
@@ -56,12 +72,24 @@ Public Class DownloadTests
 
     <Fact>
     Public Sub CheckWebConnectFailsWhenNoServerAnswers()
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
-        Try
-            Assert.Equal(-1, New Form1().checkWebConnect())
-        Finally
-            WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy()
-        End Try
+        ThroughProxy("http://127.0.0.1:1", Sub() Assert.Equal(-1, New Form1().checkWebConnect()))
+    End Sub
+
+    <Fact>
+    Public Sub ProxyCredentialsFromTheDialogReachTheServer()
+        AddBuild("1.0.0", 1)
+        ThroughProxy(Environment.GetEnvironmentVariable("TORVEREN_AUTH_PROXY"),
+            Sub()
+                _domain_kb = ""
+                NetStatus = New Form1().checkWebConnect()
+                Assert.Equal(2, NetStatus)
+                Assert.Equal(SecondServer, _domain_kb)
+                ProxyUser = "tester"
+                ProxyPass = "secret"
+                Dim pPath As String = ""
+                Assert.True(getNewProgramFilePath({"TorveRen.exe"}, pPath))
+                Assert.Equal(SecondServer & "1.0.0", pPath)
+            End Sub)
     End Sub
 
     <Fact>
@@ -73,6 +101,15 @@ Public Class DownloadTests
         Assert.Equal(FirstServer & "1.1.0", pPath)
         Assert.True(getNewProgramFilePath({"TorveRen.exe", "v=1.0.0"}, pPath))
         Assert.Equal(FirstServer & "1.0.0", pPath)
+    End Sub
+
+    <Fact>
+    Public Sub TestModeAsksTheTestServer()
+        AddBuild("1.0.0", 1)
+        gTestFlag = True
+        Dim pPath As String = ""
+        Assert.True(getNewProgramFilePath({"TorveRen.exe", "TST"}, pPath))
+        Assert.Equal("https://www.service-one.example/valvivo10000/1.0.0", pPath)
     End Sub
 
     <Fact>

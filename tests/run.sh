@@ -10,10 +10,10 @@ export TORVEREN_APP=$PWD/stubs/Valvivo/bin/Debug/net48/Valvivo.exe TORVEREN_AUTH
 servers=()
 trap 'kill "${servers[@]}"' EXIT
 for server in "18444" "18445 tester secret"; do
-    port=${server%% *}
-    bash stubs/start-server.sh $server "$TORVEREN_BUILDS" >> "$TORVEREN_SERVER_LOG" &
+    set -- $server
+    bash stubs/start-server.sh "$1" "$TORVEREN_BUILDS" "${@:2}" >> "$TORVEREN_SERVER_LOG" &
     servers+=($!)
-    for _ in $(seq 120); do (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.5; done
+    for _ in $(seq 120); do (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null && break; sleep 0.5; done
 done
 export MONO_IOMAP=all http_proxy=http://127.0.0.1:18444
 xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
