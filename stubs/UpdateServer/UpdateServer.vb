@@ -74,15 +74,14 @@ Module UpdateServer
         Do
             Dim request As Request = ReadRequest(stream)
             If request Is Nothing Then Return
-            Dim version As String = ""
             If request.Method = "POST" AndAlso request.Target = AppPath & "get_new_exe.php" Then
                 Dim parameter As JToken = JObject.Parse(request.FormField("JSON"))("Parameter")
-                version = parameter.Value(Of String)("version")
+                Dim version As String = parameter.Value(Of String)("version")
                 Console.WriteLine(host & " POST " & request.Target & " version=" & version & " machine_kb=" & parameter.Value(Of String)("machine_kb"))
                 Reply(stream, "200 OK", Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(NewExeAnswer(host, version))), "Content-Type: application/json")
             ElseIf request.Method = "HEAD" AndAlso request.Target = AppPath Then
                 Console.WriteLine(host & " HEAD " & request.Target)
-                Reply(stream, "200 OK", New Byte() {}, Nothing, True)
+                Reply(stream, "200 OK", New Byte() {})
             Else
                 Console.WriteLine(host & " " & request.Method & " " & request.Target)
                 Dim build As String = Path.Combine(Builds, Uri.UnescapeDataString(request.Target.Substring(request.Target.LastIndexOf("/"c) + 1)))
@@ -119,13 +118,13 @@ Module UpdateServer
         Return {"true", "https://" & host & AppPath & Uri.EscapeDataString(Path.GetFileName(build)), ""}
     End Function
 
-    Private Sub Reply(stream As Stream, status As String, body As Byte(), Optional header As String = Nothing, Optional headOnly As Boolean = False)
+    Private Sub Reply(stream As Stream, status As String, body As Byte(), Optional header As String = Nothing)
         Dim head As String = "HTTP/1.1 " & status & vbCrLf
         If header IsNot Nothing Then head &= header & vbCrLf
         If body IsNot Nothing Then head &= "Content-Length: " & body.Length & vbCrLf
         Dim bytes As Byte() = Encoding.ASCII.GetBytes(head & vbCrLf)
         stream.Write(bytes, 0, bytes.Length)
-        If body IsNot Nothing AndAlso Not headOnly Then stream.Write(body, 0, body.Length)
+        If body IsNot Nothing Then stream.Write(body, 0, body.Length)
         stream.Flush()
     End Sub
 
