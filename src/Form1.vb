@@ -130,10 +130,13 @@ Public Class Form1
     End Sub
 
     Private Sub downloadClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)
-        If PBar.Maximum <> e.TotalBytesToReceive Then
-            PBar.Maximum = e.TotalBytesToReceive
+        '長さの分からないダウンロードでは TotalBytesToReceive が -1 になる
+        If e.TotalBytesToReceive >= 0 Then
+            If PBar.Maximum <> e.TotalBytesToReceive Then
+                PBar.Maximum = e.TotalBytesToReceive
+            End If
+            PBar.Value = e.BytesReceived
         End If
-        PBar.Value = e.BytesReceived
         lblMSG.Text = e.ProgressPercentage().ToString() & "% (" & e.TotalBytesToReceive.ToString("0,0") & "byte 中 " & e.BytesReceived.ToString("0,0") & "byte) " & "ダウンロードが終了しました。"
         PBar.Refresh()
         lblMSG.Refresh()

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net
+Imports System.Reflection
 Imports System.Threading
 Imports Xunit
 
@@ -135,6 +136,15 @@ Public Class DownloadTests
         Assert.Equal("バージョン 9.9.9 はありません。", pPath)
         Assert.False(getNewProgramFilePath({"TorveRen.exe"}, pPath))
         Assert.Equal("", pPath)
+    End Sub
+
+    ' WebClient reports a download without Content-Length with TotalBytesToReceive -1.
+    <Fact>
+    Public Sub ProgressFollowsADownloadOfUnknownLength()
+        Dim form As New Form1()
+        Dim progress As Object = GetType(DownloadProgressChangedEventArgs).GetConstructors(BindingFlags.NonPublic Or BindingFlags.Instance)(0).Invoke({0, Nothing, 300000L, -1L})
+        GetType(Form1).GetMethod("downloadClient_DownloadProgressChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {form, progress})
+        Assert.Contains("300,000byte", form.lblMSG.Text)
     End Sub
 
     <Fact>
