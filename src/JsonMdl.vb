@@ -311,8 +311,8 @@ Module JsonMdl
         Private Delegate Sub DelegateAsyncPostFinishEventSender(ByVal pReturn As HTTPJsonPacket)
 
         ''' <summary>
-        ''' If PostRtn threw, EndInvoke in CallbackMethod rethrows it on the thread-pool thread and
-        ''' this event is not raised.
+        ''' If PostRtn threw, EndInvoke in CallbackMethod rethrows it on the thread-pool thread;
+        ''' CallbackMethod then raises JsonError with its message, and this event is not raised.
         ''' </summary>
         Private PostFinishEventSender As New DelegateAsyncPostFinishEventSender(AddressOf AsyncPostFinishEventSender)
 
@@ -480,8 +480,12 @@ Module JsonMdl
         Private Sub CallbackMethod(ByVal ar As IAsyncResult)
             ' 非同期処理の結果を受け取る
             Dim RunDlg As PostDelegate = CType(ar.AsyncState, PostDelegate)
-            'イベント発生設定
-            Me.PostFinishEventSender.Invoke( RunDlg.EndInvoke(ar) )
+            Try
+                'イベント発生設定
+                Me.PostFinishEventSender.Invoke( RunDlg.EndInvoke(ar) )
+            Catch ex As Exception
+                RaiseEvent JsonError(ex.Message, Nothing)
+            End Try
         End Sub
 
 #End Region

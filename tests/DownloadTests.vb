@@ -105,6 +105,16 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Public Sub AsyncPostReportsAFailedPostAsAJsonError()
+        Dim failed As New TaskCompletionSource(Of String)
+        Dim com As New JsonMdl.HttpJsonCommunication()
+        AddHandler com.JsonError, Sub(message, reply) failed.TrySetResult(message)
+        com.doPostAsync("missing", New JsonMdl.ActionData(), FirstServer & "missing.php")
+        Assert.True(failed.Task.Wait(10000))
+        Assert.Contains("404", failed.Task.Result)
+    End Sub
+
+    <Fact>
     Public Sub TestModeAsksTheTestServer()
         AddBuild("1.0.0", 1)
         gTestFlag = True
