@@ -703,28 +703,31 @@ Module JsonMdl
                 Catch ee As FormatException
                     '受領した文字列のフォーマットがJsonデータでなかった時の例外処理
                     RaiseEvent JsonError(ee.Message, .ResponceJsonString)
+                Finally
+                    '後始末
+                    sr.Close()
                 End Try
 
-                '後始末
-                sr.Close()
+                '非同期ポストが同時に終わっても一つずつ格納する
+                SyncLock cPackageCollection
+                    'Dictionaryに要素が存在する場合は削除する
+                    If cPackageCollection.ContainsKey(pKeyName) Then
+                        ' Removing first lets a repeated key be replaced, because Add alone throws
+                        ' ArgumentException on a duplicate.
+                        cPackageCollection.Remove( pKeyName)
+                    End If
 
-                'Dictionaryに要素が存在する場合は削除する
-                If cPackageCollection.ContainsKey(pKeyName) Then
-                    ' Removing first lets a repeated key be replaced, because Add alone throws
-                    ' ArgumentException on a duplicate.
-                    cPackageCollection.Remove( pKeyName)
-                End If
+                    '応答オブジェクトHashTableに追加
+                    cPackageCollection.Add( pKeyName, Packet )
 
-                '応答オブジェクトHashTableに追加
-                cPackageCollection.Add( pKeyName, Packet )
-
-                'Listデータに追加する
-                cPackageList.Clear
-                ' The list is rebuilt from scratch after every post so that its contents match the
-                ' dictionary's.
-                For Each Item As KeyValuePair(Of String, HTTPJsonPacket) In cPackageCollection
-                    cPackageList.Add(Item.Value)
-                Next
+                    'Listデータに追加する
+                    cPackageList.Clear
+                    ' The list is rebuilt from scratch after every post so that its contents match the
+                    ' dictionary's.
+                    For Each Item As KeyValuePair(Of String, HTTPJsonPacket) In cPackageCollection
+                        cPackageList.Add(Item.Value)
+                    Next
+                End SyncLock
 
                 ' The packet is returned even when parsing failed, in which case ReturnData keeps
                 ' its initial "null" entries.
