@@ -17,7 +17,7 @@ Module http_mod
         Dim rtnDat As New JsonMdl.ReturnData
         Dim tera_path As String = String.Empty
 
-        SyncLock syncobj
+        SyncLock JsonCom
             If True Then
 
                 syncobj = "getNewProgramFilePath"
