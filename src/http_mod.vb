@@ -17,6 +17,7 @@ Module http_mod
         Dim rtnDat As New JsonMdl.ReturnData
         Dim tera_path As String = String.Empty
 
+Retry:
         SyncLock JsonCom
             If True Then
 
@@ -58,12 +59,10 @@ Module http_mod
         End SyncLock
 
         ' First element "false" means the service is not ready; it waits 10 ms and asks again with
-        ' the same arguments, with no retry limit. pPath is ByRef, so the retry fills the caller's
-        ' variable, and the retry's result is returned.
+        ' the same arguments, with no retry limit.
         If rtnDat(0).ToString = "false" Then
             System.Threading.Thread.Sleep(10)
-            getNewProgramFilePath = getNewProgramFilePath(cmds, pPath)
-            Exit Function
+            GoTo Retry
         ElseIf rtnDat(1).ToString <> "null" And rtnDat(1).ToString <> String.Empty Then
             Dim obj As Object = rtnDat(1)
 
