@@ -194,7 +194,7 @@ Public Class Form1
                     ElseIf e.Message.IndexOf("(407) Proxy Authentication Required") >= 0 Then
                         ret = 2
                         _domain_kb = ck_server
-                    Else
+                    ElseIf ret <> 2 Then
                         ret = -1
                     End If
                 Finally
