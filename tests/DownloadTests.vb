@@ -102,6 +102,8 @@ Public Class DownloadTests
         Assert.Equal(FirstServer & "1.1.0", pPath)
         Assert.True(getNewProgramFilePath({"TorveRen.exe", "v=1.0.0"}, pPath))
         Assert.Equal(FirstServer & "1.0.0", pPath)
+        Assert.True(getNewProgramFilePath({"TorveRen.exe", "x"}, pPath))
+        Assert.Equal(FirstServer & "1.1.0", pPath)
     End Sub
 
     <Fact>
