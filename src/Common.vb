@@ -17,8 +17,7 @@ Module Common
 
     'Exeファイルのパスを返す
     Public Function GetAppPath() As String
-        Dim ret As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
-        Return ret
+        Return Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
     End Function
 
 

@@ -107,8 +107,6 @@ Module JsonMdl
                 Return Me.cJsonObject
             End Get
             Set(value As Object)
-                Dim Obj As Object
-
                 ' Clearing first keeps the list limited to the latest response, even when it has
                 ' fewer elements than the last one.
                 cJsonList.Clear
@@ -116,11 +114,10 @@ Module JsonMdl
                 ' For a JObject each Item is a JProperty in document order, and for a JArray each
                 ' Item is an element token. value must not be Nothing, because For Each over
                 ' Nothing throws.
-                For Each Item As Object In CType(value,Object)
+                For Each Item As Object In value
                     '一旦Listに要素を格納する
                     '（後で可能であればDictionaryに変換したいため）
-                    Obj = Item 
-                    Me.cJsonList.Add( Obj )
+                    Me.cJsonList.Add( Item )
                 Next
 
                 Me.cJsonObject = value
