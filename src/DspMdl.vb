@@ -49,7 +49,6 @@ Module DspMdl
     '******************************************************************************
     Public Sub LabelFrameGradient(ByVal pLabel As Label, ByVal pColor As Color)
 
-        Dim C As Color = pLabel.BackColor 'Labelの色
         ' The gradient fills the whole bitmap, so it must come before the frame lines or it would
         ' cover them.
         LabelGradient(pLabel, pColor)     'Labelの色からpColorへグラデーション
@@ -188,8 +187,6 @@ Module DspMdl
     'Labelにフレーム描画
     '******************************************************************************
     Private Sub LabelButtonDrawBtn(ByVal pLabel As Label)
-
-        Dim C As Color = pLabel.BackColor
 
         'Labelにグラデーション描画
         '-----------------------------------------------
