@@ -187,7 +187,7 @@ Public Class Form1
                     _domain_kb = ck_server
                     Exit Do
                 Catch e As Exception
-                    PrintLog("WEB接続確認失敗：" & e.Message.ToString())
+                    PrintLog("WEB接続確認失敗：" & e.Message)
                     If e.Message.IndexOf("(407) プロキシ認証が必要です") >= 0 Then
                         ret = 2
                         _domain_kb = ck_server
