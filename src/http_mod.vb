@@ -4,7 +4,6 @@ Module http_mod
     Public Const TEST_SERVER = "https://www.service-one.example/valvivo10000/"
 
     Private WithEvents JsonCom As New JsonMdl.HttpJsonCommunication
-    Public syncobj As New Object
     Public _domain_kb As String = ""
 
     ''' <summary>
@@ -18,8 +17,6 @@ Module http_mod
 
 Retry:
         SyncLock JsonCom
-            syncobj = "getNewProgramFilePath"
-
             ' _domain_kb starts empty and must be set before calling; Target is appended to
             ' it.
             JsonCom.Path = _domain_kb
